@@ -35,6 +35,23 @@ Public Class CalteLinTests
         Application.DoEvents()
     End Sub
 
+    Private Sub FindTerminals()
+        Environment.SetEnvironmentVariable("PRIVIFEN_TERMINALS", "Front:T1,Back:T2")
+        Dim found = False
+        AddHandler control.TerminalListChanged, Sub() found = True
+        control.startServerListenThread()
+        PumpUntil(Function() found)
+        Assert.True(found)
+    End Sub
+
+    Private Shared Sub PumpUntil(ByVal done As Func(Of Boolean))
+        Dim deadline = Date.Now.AddSeconds(10)
+        Do Until done() OrElse Date.Now > deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
     <Fact>
     Public Sub HostShowsTheTerminalControl()
         Dim inner = control.Controls.Cast(Of Control).Single()
@@ -149,6 +166,21 @@ Public Class CalteLinTests
     End Sub
 
     <Fact>
+    Public Sub TerminalsAreFoundAndListed()
+        FindTerminals()
+        Assert.Equal({"Front", "Back"}, DirectCast(control.getTerminalList(), String()))
+        Assert.Equal({"T1", "T2"}, DirectCast(control.getTerminalListById(), String()))
+    End Sub
+
+    <Fact>
+    Public Sub TerminalTestAnswersForListedTerminalsOnly()
+        FindTerminals()
+        Assert.Contains("Back (T2)", CStr(control.sendTerminalTest("T2")))
+        Assert.Contains("T3 not found", CStr(control.sendTerminalTest("T3")))
+        Assert.Throws(Of NullReferenceException)(Function() control.sendTerminalTest(Nothing))
+    End Sub
+
+    <Fact>
     Public Sub CreateObjectMakesTheClassNamed()
         Using made = DirectCast(control.createobject("CalteLin.CalteLin"), CalteLin.CalteLin)
         End Using
@@ -182,12 +214,15 @@ Public Class CalteLinTests
     <InlineData("sendMerchantList")>
     <InlineData("sendCardList")>
     Public Sub EachSendReachesItsInnerCall(ByVal outer As String, Optional ByVal inner As String = Nothing)
+        Dim statusChanged = False
+        AddHandler control.StatusChanged, Sub() statusChanged = True
         Dim request = control.createobject("System.Collections.Hashtable")
         request("Amount") = "10.00"
         Dim args = If(outer = "sendSettlement", {"T1", request}, {request})
         Dim response = CallByName(control, outer, CallType.Method, args)
         Assert.Equal(If(inner, outer), response("Call"))
         Assert.Same(request, response("Request"))
+        Assert.True(statusChanged)
     End Sub
 
     <Fact>
