@@ -30,26 +30,17 @@ Public Class CalteLinTests
         type.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static).Invoke(target, args)
     End Sub
 
-    Private Sub FocusInside()
-        control.Controls(0).Focus()
-        Application.DoEvents()
-    End Sub
-
     Private Sub FindTerminals()
         Environment.SetEnvironmentVariable("PRIVIFEN_TERMINALS", "Front:T1,Back:T2")
         Dim found = False
         AddHandler control.TerminalListChanged, Sub() found = True
         control.startServerListenThread()
-        PumpUntil(Function() found)
-        Assert.True(found)
-    End Sub
-
-    Private Shared Sub PumpUntil(ByVal done As Func(Of Boolean))
         Dim deadline = Date.Now.AddSeconds(10)
-        Do Until done() OrElse Date.Now > deadline
+        Do Until found OrElse Date.Now > deadline
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         Loop
+        Assert.True(found)
     End Sub
 
     <Fact>
@@ -145,7 +136,8 @@ Public Class CalteLinTests
     <InlineData(False)>
     <InlineData(True)>
     Public Sub LeavingValidatesTheWholeControl(ByVal cancel As Boolean)
-        FocusInside()
+        control.Controls(0).Focus()
+        Application.DoEvents()
         Dim raised As New List(Of String)
         AddHandler control.Leave, Sub() raised.Add("Leave")
         AddHandler control.Validating,
