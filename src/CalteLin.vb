@@ -156,7 +156,7 @@ Partial Public Class CalteLin
         ' processing.
         If m.Msg = 7 Then
             Me.OnEnter(New EventArgs())
-        ElseIf m.Msg = 528 AndAlso (m.WParam.ToInt32() = 513 OrElse m.WParam.ToInt32() = 516) Then
+        ElseIf m.Msg = 528 AndAlso (m.WParam.ToInt64() = 513 OrElse m.WParam.ToInt64() = 516) Then
             ' Enter is raised only when focus is not already inside the control, so a click within
             ' it does not raise it twice.
             If Not ContainsFocus Then
