@@ -205,10 +205,10 @@ Partial Public Class CalteLin
     Public Event TerminalListChanged()
     Public Event StatusChanged()
 
-    Private Sub PrivifenConnectControl1_TerminalListChanged(ByVal param As String) Handles VbaControl1.TerminalListChanged
+    Private Sub VbaControl1_TerminalListChanged(ByVal param As String) Handles VbaControl1.TerminalListChanged
         RaiseEvent TerminalListChanged()
     End Sub
-    Private Sub PrivifenConnectControl1_StatusChanged(ByVal param As String) Handles VbaControl1.StatusChanged
+    Private Sub VbaControl1_StatusChanged(ByVal param As String) Handles VbaControl1.StatusChanged
         RaiseEvent StatusChanged()
     End Sub
 
